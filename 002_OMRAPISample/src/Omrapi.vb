@@ -3,7 +3,7 @@
 ''' DllNotFoundException at that call, not at startup. With no Ansi, Unicode or Auto modifier,
 ''' String and Char arguments are marshalled as ANSI.
 ''' </summary>
-Module Omrapi
+Public Module Omrapi
 
     Public Declare Function OMR_OpenDeviceUSB Lib "OMRAPI.dll" Alias "OMR_OpenDeviceUSB" () As UInteger
     Public Declare Function OMR_CloseDevice Lib "OMRAPI.dll" () As UInteger
