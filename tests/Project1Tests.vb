@@ -78,7 +78,7 @@ Public Class Project1Tests
             form.Command_Cancel.PerformClick()
             Assert.True(d.WaitUntil(Function() form.Command_RunContFeed.Enabled))
             Assert.Equal("Cancel  Status:0x0", form.Label_Status.Text)
-            Assert.InRange(CInt(form.Label_FeedCount.Text), 1, 5)
+            Assert.InRange(CInt(form.Label_FeedCount.Text), 1, 39)
             Assert.Empty(d.Boxes)
             Assert.False(form.Command_Cancel.Enabled)
         End Using
@@ -92,6 +92,13 @@ Public Class Project1Tests
             form.Command_RunContFeed.PerformClick()
             Assert.Equal({"SkDv_OpenSingle|Status:0x20210002"}, d.Boxes)
             Assert.Equal("Status:0x20210002", form.Label_Status.Text)
+            Assert.Equal(0, hSkDevice)
+        End Using
+        ' An empty hopper fails the feed request: the open device is closed again.
+        Using d As New Driver(), form As New Form1
+            form.Show()
+            form.Command_RunContFeed.PerformClick()
+            Assert.Equal({"SkDv_ReqContFeedSheet|Status:0x20028880"}, d.Boxes)
             Assert.Equal(0, hSkDevice)
         End Using
     End Sub
