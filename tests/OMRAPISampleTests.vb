@@ -38,6 +38,18 @@ Public Class OMRAPISampleTests
         End Using
     End Sub
 
+    ''' <summary>Mark read once more with only the given units on the reader: the boxes shown.</summary>
+    Private Shared Function ReadWithUnits(ByVal units As String, ByVal d As Driver, ByVal form As OMRAPI_Sample.OMRAPI_Sample) As List(Of String)
+        Try
+            Environment.SetEnvironmentVariable("OMR_UNITS", units)
+            d.Boxes.Clear()
+            form.B_MARK_ONLY.PerformClick()
+            Return d.Boxes
+        Finally
+            Environment.SetEnvironmentVariable("OMR_UNITS", Nothing)
+        End Try
+    End Function
+
     <Fact>
     Public Sub BarcodesListEachCodeOrSayTheUnitIsNotConnected()
         Using d As New Driver(Driver.Sheet(1, "1,0,0,0,0", "C a,AB-12" & vbLf & "C h,X9" & vbLf)), form As New OMRAPI_Sample.OMRAPI_Sample
@@ -47,14 +59,7 @@ Public Class OMRAPISampleTests
             Assert.Equal({HOPPER_EMPTY}, d.Boxes)
             Assert.Contains("[BarcodeData],ReadingCount,02" & vbLf & "01,CODE-39        :AB-12" & vbLf & "02,CODE-93        :X9" & vbLf,
                             Lf(form.RICH_TEXT_BOX.Text))
-            Try
-                Environment.SetEnvironmentVariable("OMR_UNITS", "back,printer")
-                d.Boxes.Clear()
-                form.B_MARK_ONLY.PerformClick()
-                Assert.Equal({"OMRAPI_Sample|バーコードユニットは未接続です｡"}, d.Boxes)
-            Finally
-                Environment.SetEnvironmentVariable("OMR_UNITS", Nothing)
-            End Try
+            Assert.Equal({"OMRAPI_Sample|バーコードユニットは未接続です｡"}, ReadWithUnits("back,printer", d, form))
         End Using
     End Sub
 
@@ -65,14 +70,7 @@ Public Class OMRAPISampleTests
             form.CHECK_PRINT.Checked = True
             form.B_MARK_ONLY.PerformClick()
             Assert.Equal({HOPPER_EMPTY}, d.Boxes)
-            Try
-                Environment.SetEnvironmentVariable("OMR_UNITS", "back,barcode")
-                d.Boxes.Clear()
-                form.B_MARK_ONLY.PerformClick()
-                Assert.Equal({"OMRAPI_Sample|プリンタユニットは未接続です｡"}, d.Boxes)
-            Finally
-                Environment.SetEnvironmentVariable("OMR_UNITS", Nothing)
-            End Try
+            Assert.Equal({"OMRAPI_Sample|プリンタユニットは未接続です｡"}, ReadWithUnits("back,barcode", d, form))
         End Using
     End Sub
 
