@@ -88,12 +88,10 @@ Namespace Global
     Public Module SkDvSr3500ImgApi
 
         Public Enum COLOR_TYPE_11000
-            COLOR_TYPE_11000_GRAY = 0
             COLOR_TYPE_11000_COLOR = 1
         End Enum
 
         Public Enum ENCODER_TYPE_3500
-            _ENCODER_TYPE_3500_BMP = 0
             _ENCODER_TYPE_3500_JPEG = 1
         End Enum
 
@@ -102,8 +100,6 @@ Namespace Global
         End Enum
 
         Public Enum FACE_TYPE_11000
-            FACE_TYPE_11000_FRONT = 0
-            FACE_TYPE_11000_BACK = 1
             FACE_TYPE_11000_BOTH_SIDES = 2
         End Enum
 
