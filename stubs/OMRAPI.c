@@ -243,19 +243,19 @@ int OMR_FeedSheet(void)
     return 1;
 }
 
-/* Copies the fed sheet's rows of one side, no more than info says the buffer holds. */
+/* Copies the fed sheet's rows of one side, no more than info says the buffer holds; returns the status. */
 int OMR_GetMarks(int page, OMR_MARK_INFO *info, unsigned char *marks)
 {
     int r, rows, columns;
-    if (!ready()) return 0;
-    if (page < 0 || page > 1) return fail(SR_WRONG_PARAMETER);
+    if (!ready()) return SR_DISCONNECTED;
+    if (page < 0 || page > 1) return last_error = SR_WRONG_PARAMETER;
     rows = sheet.rows[page] < info->rows ? sheet.rows[page] : info->rows;
     columns = sheet.columns[page] < info->columns ? sheet.columns[page] : info->columns;
     for (r = 0; r < rows; r++) memcpy(marks + r * columns, sheet.marks[page] + r * SR_COL_MAX, columns);
     info->type = 16;
     info->rows = rows;
     info->columns = columns;
-    return 1;
+    return SR_SUCCESS;
 }
 
 int OMR_GetBarcodeInfo(int *read_count, int *setting_count)

@@ -80,7 +80,7 @@ Public Class OMRAPISampleTests
             Environment.SetEnvironmentVariable("SHEET_HOPPER", IO.Path.Combine(d.Hopper, "none"))
             form.Show()
             form.B_MARK_ONLY.PerformClick()
-            Assert.Equal({"OMRAPI_Sample|OMR_OpenDeviceUSB エラー (0x2)"}, d.Boxes)
+            Assert.Equal({"OMRAPI_Sample|OMR_OpenDeviceUSB エラー (0x00000002)"}, d.Boxes)
             Assert.Equal("", form.RICH_TEXT_BOX.Text)
         End Using
     End Sub

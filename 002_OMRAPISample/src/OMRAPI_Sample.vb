@@ -81,7 +81,7 @@ Public Class OMRAPI_Sample
         '機器情報を取得
         dwDeviceInfo = OMR_GetDeviceInfo
 
-        If &HFFFFFFFFFFFFFFFFUL = dwDeviceInfo Then
+        If &HFFFFFFFFUI = dwDeviceInfo Then
             ErrorMessage("OMR_GetDeviceInfo", OMR_GetLastError)
             GoTo OPENDEVICE_ERROR
         End If
@@ -108,7 +108,7 @@ Public Class OMRAPI_Sample
             GoTo OPENDEVICE_ERROR
         End If
         lPanelConfig = OMR_GetPanelConfig
-        If Not bReturn Then
+        If 0UL <> OMR_GetLastError Then
             ErrorMessage("OMR_GetPanelConfig", OMR_GetLastError)
             GoTo OPENDEVICE_ERROR
         End If
@@ -312,7 +312,7 @@ Public Class OMRAPI_Sample
             strTextBuffer += "[Front MarkData]" & vbCrLf
 
             dwStatus = OMR_GetMarks(0, MarkInfo, MarkData(0)) 'OMRデータ読込
-            If Not bReturn Then
+            If OMR_STATUS.SR_SUCCESS <> dwStatus Then
                 ErrorMessage("OMR_GetMarks", dwStatus)
                 Exit While
             End If
@@ -324,7 +324,7 @@ Public Class OMRAPI_Sample
             If ((dwDeviceInfo And &HF0000UL) = &H10000UL) And (lSheetLength = 1) Then
                 strTextBuffer += "[Back MarkData]" & vbCrLf
                 dwStatus = OMR_GetMarks(1, MarkInfo, MarkData(0)) 'OMRデータ読込
-                If Not bReturn Then
+                If OMR_STATUS.SR_SUCCESS <> dwStatus Then
                     ErrorMessage("OMR_GetMarks", dwStatus)
                     Exit While
                 End If
@@ -429,8 +429,8 @@ OPENDEVICE_ERROR:
     '説明： エラーメッセージを表示
     '-------------------------------------------------
     Public Sub ErrorMessage(ByRef sFuncName As String, ByVal dwStatus As Integer)
-        ' The status is shown as hexadecimal text from Hex.
-        Dim sException As String = String.Format("{0} エラー (0x{1:00000000})", sFuncName, Hex(dwStatus))
+        ' The status is shown as eight hexadecimal digits.
+        Dim sException As String = String.Format("{0} エラー (0x{1:X8})", sFuncName, dwStatus)
 
         MessageBox.Show( _
               sException, _
@@ -494,7 +494,7 @@ OPENDEVICE_ERROR:
 
         For i = 0 To (nReadCount - 1)
             message = Nothing
-            ' The type byte is a letter code. "@" assigns no type.
+            ' The type byte is a letter code. "@" leaves the type blank.
             Select Case Chr(sBcType(i))
                 Case "a"
                     type = "CODE-39"
@@ -514,6 +514,7 @@ OPENDEVICE_ERROR:
                     type = "CODE-93"
                 Case "@"
                     '解読中
+                    type = Nothing
                 Case Else
                     type = "UNKNOWN"
             End Select

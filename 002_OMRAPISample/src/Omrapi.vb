@@ -8,7 +8,7 @@ Public Module Omrapi
     Public Declare Function OMR_OpenDeviceUSB Lib "OMRAPI.dll" Alias "OMR_OpenDeviceUSB" () As UInteger
     Public Declare Function OMR_CloseDevice Lib "OMRAPI.dll" () As UInteger
     Public Declare Function OMR_GetLastError Lib "OMRAPI.dll" () As UInteger
-    Public Declare Function OMR_FormatMessage Lib "OMRAPI.dll" (ByVal status As UInteger, ByVal iLanguage As Int32) As Byte
+    Public Declare Function OMR_FormatMessage Lib "OMRAPI.dll" (ByVal status As UInteger, ByVal iLanguage As Int32) As IntPtr
 
     ''' <summary>
     ''' Unnumbered members count up from the previous value, so SR_UNSUCCESSFUL is 1 and
