@@ -53,13 +53,16 @@ Friend Class Form1
 #Region " Command_Cancel_Click "
     Private Sub Command_Cancel_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Command_Cancel.Click
 
-        'Is the device open?
-        If (0 <> hSkDevice) Then
+        ' Under the form's lock, so the worker cannot close the device between the check and the cancel.
+        SyncLock Me
+            'Is the device open?
+            If (0 <> hSkDevice) Then
 
-            'Cancel the continuous feed
-            SkDv_ReqContFeed_Cancel(hSkDevice)
+                'Cancel the continuous feed
+                SkDv_ReqContFeed_Cancel(hSkDevice)
 
-        End If
+            End If
+        End SyncLock
 
     End Sub
 #End Region
@@ -251,12 +254,14 @@ CLOSE_DEV:
 
         End While
 
-        ' Closed on the worker thread after the last data is read. Resetting the handle lets the
-        ' form close again.
-        If (0 <> hSkDevice) Then
-            Call SkDv_Close(hSkDevice)
-            hSkDevice = 0
-        End If
+        ' Closed on the worker thread after the last data is read, under the lock that Cancel takes.
+        ' Resetting the handle lets the form close again.
+        SyncLock Me
+            If (0 <> hSkDevice) Then
+                Call SkDv_Close(hSkDevice)
+                hSkDevice = 0
+            End If
+        End SyncLock
 
         BackgroundWorker_ContFeedData.ReportProgress(-1)
 
