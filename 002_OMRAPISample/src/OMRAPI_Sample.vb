@@ -15,15 +15,15 @@ Public Class OMRAPI_Sample
 
         Dim lColPerRead As Long
         Dim lReadingMethod As Long
-        Dim lSheetLength As Long
+        Dim lBackSensorUnit As Long
         Dim lSheetThickness As Long
         Dim lPanelConfig As Long
-        Dim lBackSensor As Long
+        Dim lMultipleValue As Long
 
-        Dim lBuzzerDetection_A As Long
-        Dim lBuzzerDetection_B As Long
-        Dim lBuzzerCheckSum_A As Long
-        Dim lBuzzerCheckSum_B As Long
+        Dim lSkewCol As Long
+        Dim lSkewLevel As Long
+        Dim lBuzzerVolume As Long
+        Dim lBuzzerTone As Long
 
         Dim bPrint As Boolean               'プリンタ印字フラグ
         Dim bReadBarCode As Boolean         'バーコード読込フラグ
@@ -92,7 +92,7 @@ Public Class OMRAPI_Sample
             ErrorMessage("OMR_GetNumberOfColumnsToRead", OMR_GetLastError)
             GoTo OPENDEVICE_ERROR
         End If
-        bReturn = OMR_GetReadingMethod(lReadingMethod, lBackSensor)
+        bReturn = OMR_GetReadingMethod(lReadingMethod, lMultipleValue)
         If Not bReturn Then
             ErrorMessage("OMR_GetReadingMethod", OMR_GetLastError)
             GoTo OPENDEVICE_ERROR
@@ -102,7 +102,7 @@ Public Class OMRAPI_Sample
             ErrorMessage("OMR_GetSheetThickness", OMR_GetLastError)
             GoTo OPENDEVICE_ERROR
         End If
-        bReturn = OMR_GetWarningError(dwWarningError, lBuzzerDetection_A, lBuzzerDetection_B)
+        bReturn = OMR_GetWarningError(dwWarningError, lSkewCol, lSkewLevel)
         If Not bReturn Then
             ErrorMessage("OMR_GetWarningError", OMR_GetLastError)
             GoTo OPENDEVICE_ERROR
@@ -112,7 +112,7 @@ Public Class OMRAPI_Sample
             ErrorMessage("OMR_GetPanelConfig", OMR_GetLastError)
             GoTo OPENDEVICE_ERROR
         End If
-        bReturn = OMR_GetBuzzerConfig(lBuzzerCheckSum_A, lBuzzerCheckSum_B)
+        bReturn = OMR_GetBuzzerConfig(lBuzzerVolume, lBuzzerTone)
         If Not bReturn Then
             ErrorMessage("OMR_GetBuzzerConfig", OMR_GetLastError)
             GoTo OPENDEVICE_ERROR
@@ -130,15 +130,15 @@ Public Class OMRAPI_Sample
             ErrorMessage("OMR_SetNumberOfColumnsToRead", OMR_GetLastError)
             GoTo OPENDEVICE_ERROR
         End If
-        bReturn = OMR_SetReadingMethod(lReadingMethod, lBackSensor)
+        bReturn = OMR_SetReadingMethod(lReadingMethod, lMultipleValue)
         If Not bReturn Then
             ErrorMessage("OMR_SetReadingMethod", OMR_GetLastError)
             GoTo OPENDEVICE_ERROR
         End If
         ' The settings block writes back the values it just read, with two exceptions.
-        ' lSheetLength is forced to 1 here, and the back side is read only while it is 1.
-        lSheetLength = 1
-        bReturn = OMR_SetBackSensorUnit(lSheetLength)
+        ' lBackSensorUnit is forced to 1 here, and the back side is read only while it is 1.
+        lBackSensorUnit = 1
+        bReturn = OMR_SetBackSensorUnit(lBackSensorUnit)
         If Not bReturn Then
             ErrorMessage("OMR_SetBackSensorUnit", OMR_GetLastError)
             GoTo OPENDEVICE_ERROR
@@ -148,11 +148,11 @@ Public Class OMRAPI_Sample
             ErrorMessage("OMR_SetSheetThickness", OMR_GetLastError)
             GoTo OPENDEVICE_ERROR
         End If
-        ' Both buzzer detection values are reset to 1, replacing the values read from
+        ' Both skew values are reset to 1, replacing the values read from
         ' OMR_GetWarningError. dwWarningError is written back as it was read.
-        lBuzzerDetection_A = 1  'デフォルト値
-        lBuzzerDetection_B = 1  'デフォルト値
-        bReturn = OMR_SetWarningError(dwWarningError, lBuzzerDetection_A, lBuzzerDetection_B)
+        lSkewCol = 1  'デフォルト値
+        lSkewLevel = 1  'デフォルト値
+        bReturn = OMR_SetWarningError(dwWarningError, lSkewCol, lSkewLevel)
         If Not bReturn Then
             ErrorMessage("OMR_SetWarningError", OMR_GetLastError)
             GoTo OPENDEVICE_ERROR
@@ -162,7 +162,7 @@ Public Class OMRAPI_Sample
             ErrorMessage("OMR_SetPanelConfig", OMR_GetLastError)
             GoTo OPENDEVICE_ERROR
         End If
-        bReturn = OMR_SetBuzzerConfig(lBuzzerCheckSum_A, lBuzzerCheckSum_B)
+        bReturn = OMR_SetBuzzerConfig(lBuzzerVolume, lBuzzerTone)
         If Not bReturn Then
             ErrorMessage("OMR_SetBuzzerConfig", OMR_GetLastError)
             GoTo OPENDEVICE_ERROR
@@ -320,8 +320,8 @@ Public Class OMRAPI_Sample
             ' MarkData.
             strTextBuffer += OutputMarkData(MarkInfo, MarkData)
             ' The back side is read only when bits 16 to 19 of the device info equal 1 and
-            ' lSheetLength is 1.
-            If ((dwDeviceInfo And &HF0000UL) = &H10000UL) And (lSheetLength = 1) Then
+            ' lBackSensorUnit is 1.
+            If ((dwDeviceInfo And &HF0000UL) = &H10000UL) And (lBackSensorUnit = 1) Then
                 strTextBuffer += "[Back MarkData]" & vbCrLf
                 dwStatus = OMR_GetMarks(1, MarkInfo, MarkData(0)) 'OMRデータ読込
                 If OMR_STATUS.SR_SUCCESS <> dwStatus Then
