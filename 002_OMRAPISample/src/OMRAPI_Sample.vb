@@ -33,12 +33,12 @@ Public Class OMRAPI_Sample
         Dim dwWarningError As UInteger
 
         Dim MarkInfo As New OMR_MARK_INFO
-        Dim ID(20) As Byte
+        Dim ID(SR_ID_LENGTH_MAX) As Byte
 
         ' Holds one side's grid of 48 columns by 155 rows, which needs 7440 bytes. The bound 48 *
         ' 155 gives 7441 elements. It must stay at least columns * rows as set before each
         ' OMR_GetMarks call.
-        Dim MarkData(48 * 155) As Byte          'マークデータ格納用配列
+        Dim MarkData(SR_COL_MAX * SR_ROW_MAX) As Byte          'マークデータ格納用配列
 
         Dim iCount As Integer
         Dim nAreaCount As Integer = 0               'バーコードエリア数
@@ -137,7 +137,7 @@ Public Class OMRAPI_Sample
         End If
         ' The settings block writes back the values it just read, with two exceptions.
         ' lBackSensorUnit is forced to 1 here, and the back side is read only while it is 1.
-        lBackSensorUnit = 1
+        lBackSensorUnit = SR_ENABLE
         bReturn = OMR_SetBackSensorUnit(lBackSensorUnit)
         If Not bReturn Then
             ErrorMessage("OMR_SetBackSensorUnit", OMR_GetLastError)
@@ -176,8 +176,8 @@ Public Class OMRAPI_Sample
         If bReadBarCode Then
             ' The barcode unit counts as present only when bits 20 to 23 of the device info hold 1
             ' or 2. For example, &H100000 passes.
-            If ((dwDeviceInfo And &HF00000UL) <> &H100000UL) _
-                And ((dwDeviceInfo And &HF00000UL) <> &H200000UL) Then
+            If ((dwDeviceInfo And SR_DEVICE_UNIT_BARCODE_MASK) <> SR_DEVICE_UNIT_BARCODE_V) _
+                And ((dwDeviceInfo And SR_DEVICE_UNIT_BARCODE_MASK) <> SR_DEVICE_UNIT_BARCODE_H) Then
 
                 MessageBox.Show( _
                      "バーコードユニットは未接続です｡", _
@@ -186,7 +186,7 @@ Public Class OMRAPI_Sample
                      MessageBoxIcon.Information)
                 GoTo OPENDEVICE_ERROR
             End If
-            bReturn = OMR_SetBarcodeReaderUnit(1)    'バーコードリーダ動作設定(0:使用しない 1:使用)
+            bReturn = OMR_SetBarcodeReaderUnit(SR_ENABLE)    'バーコードリーダ動作設定(0:使用しない 1:使用)
             If Not bReturn Then
                 ErrorMessage("OMR_SetBarcodeReaderUnit", OMR_GetLastError)
                 GoTo OPENDEVICE_ERROR
@@ -215,8 +215,8 @@ Public Class OMRAPI_Sample
         If bPrint Then
             ' The printer unit counts as present when bits 24 to 27 hold 1, or when the bits from
             ' 28 up hold 1.
-            If ((dwDeviceInfo And &HF000000UL) <> &H1000000UL) _
-                And ((dwDeviceInfo And &HFFFFFFFFF0000000UL) <> &H10000000UL) Then
+            If ((dwDeviceInfo And SR_DEVICE_UNIT_PRINTER_MASK) <> SR_DEVICE_UNIT_PRINTER) _
+                And ((dwDeviceInfo And SR_DEVICE_UNIT_STACKER_MASK) <> SR_DEVICE_UNIT_STACKER) Then
                 MessageBox.Show( _
                      "プリンタユニットは未接続です｡", _
                      "OMRAPI_Sample", _
@@ -225,12 +225,12 @@ Public Class OMRAPI_Sample
                 GoTo OPENDEVICE_ERROR
             End If
             ' 内部印字文字列
-            bReturn = OMR_SetPrinterUnit(1)  ' プリンタユニットを使用する
+            bReturn = OMR_SetPrinterUnit(SR_ENABLE)  ' プリンタユニットを使用する
             If Not bReturn Then
                 ErrorMessage("OMR_SetPrinterUnit", OMR_GetLastError)
                 GoTo OPENDEVICE_ERROR
             End If
-            bReturn = OMR_SetPrinterUnit(1)  ' プリンタユニットを使用する
+            bReturn = OMR_SetPrinterUnit(SR_ENABLE)  ' プリンタユニットを使用する
             If Not bReturn Then
                 ErrorMessage("OMR_SetPrinterUnit", OMR_GetLastError)
                 GoTo OPENDEVICE_ERROR
@@ -298,7 +298,7 @@ Public Class OMRAPI_Sample
             bReturn = OMR_FeedSheet()               'シート給紙
             ' The feed result comes from OMR_GetLastError, not bReturn. &H40110000 is treated as
             ' an empty hopper. Any other nonzero code is reported as an error.
-            If (0UL <> OMR_GetLastError) And (&H40110000UL = OMR_GetLastError) Then
+            If (0UL <> OMR_GetLastError) And (OMR_STATUS.SR_ERROR_STATUS_Q1 = OMR_GetLastError) Then
                 MsgBox("ホッパが空になりました｡", MsgBoxStyle.Information, "OMRAPI_Sample")
                 Exit While
             ElseIf 0UL <> OMR_GetLastError Then
@@ -307,8 +307,8 @@ Public Class OMRAPI_Sample
             End If
 
             ' Reset before each sheet so the read size matches the MarkData buffer: 48 * 155.
-            MarkInfo.columns = 48
-            MarkInfo.rows = 155
+            MarkInfo.columns = SR_COL_MAX
+            MarkInfo.rows = SR_ROW_MAX
             strTextBuffer += "[Front MarkData]" & vbCrLf
 
             dwStatus = OMR_GetMarks(0, MarkInfo, MarkData(0)) 'OMRデータ読込
@@ -321,7 +321,7 @@ Public Class OMRAPI_Sample
             strTextBuffer += OutputMarkData(MarkInfo, MarkData)
             ' The back side is read only when bits 16 to 19 of the device info equal 1 and
             ' lBackSensorUnit is 1.
-            If ((dwDeviceInfo And &HF0000UL) = &H10000UL) And (lBackSensorUnit = 1) Then
+            If ((dwDeviceInfo And SR_DEVICE_UNIT_BACK_MASK) = SR_DEVICE_UNIT_BACK) And (lBackSensorUnit = SR_ENABLE) Then
                 strTextBuffer += "[Back MarkData]" & vbCrLf
                 dwStatus = OMR_GetMarks(1, MarkInfo, MarkData(0)) 'OMRデータ読込
                 If OMR_STATUS.SR_SUCCESS <> dwStatus Then
@@ -415,8 +415,7 @@ OPENDEVICE_ERROR:
                 "OMRAPI_Sample", _
                 MessageBoxButtons.YesNo, _
                 MessageBoxIcon.Information)
-        ' 6 is the value of DialogResult.Yes.
-        If iRet = 6 Then
+        If iRet = DialogResult.Yes Then
             Me.Close()
         End If
     End Sub
