@@ -126,10 +126,10 @@ Friend Class Form1
         For i = 0 To 1
 
             ImageConf3500.Face(i).iEnable = 1
-            ImageConf3500.Face(i).iColorType = CInt(SkDvSr3500ImgApi.COLOR_TYPE_11000.COLOR_TYPE_11000_COLOR)
-            ImageConf3500.Face(i).iEncoder = CInt(SkDvSr3500ImgApi.ENCODER_TYPE_3500._ENCODER_TYPE_3500_JPEG)
+            ImageConf3500.Face(i).iColorType = SkDvSr3500ImgApi.COLOR_TYPE_11000.COLOR_TYPE_11000_COLOR
+            ImageConf3500.Face(i).iEncoder = SkDvSr3500ImgApi.ENCODER_TYPE_3500._ENCODER_TYPE_3500_JPEG
             ImageConf3500.Face(i).iParam = 85
-            ImageConf3500.Face(i).iRotate = CInt(SkDvSr3500ImgApi.ROTATE_TYPE_11000.ROTATE_TYPE_11000_NONE)
+            ImageConf3500.Face(i).iRotate = SkDvSr3500ImgApi.ROTATE_TYPE_11000.ROTATE_TYPE_11000_NONE
             ImageConf3500.Face(i).iResoMode = 1
             ImageConf3500.Face(i).iResolution = 300
 
@@ -146,8 +146,8 @@ Friend Class Form1
         If (0 <> lStatus) Then : szName = "SkDv_GetBcrConfEx" : GoTo CLOSE_DEV
         End If
 
-        bcrConf.iScanningSide = CInt(SkDvSr3500ImgApi.FACE_TYPE_11000.FACE_TYPE_11000_BOTH_SIDES)
-        bcrConf.iColorType = CInt(SkDvSr3500ImgApi.COLOR_TYPE_11000.COLOR_TYPE_11000_COLOR)
+        bcrConf.iScanningSide = SkDvSr3500ImgApi.FACE_TYPE_11000.FACE_TYPE_11000_BOTH_SIDES
+        bcrConf.iColorType = SkDvSr3500ImgApi.COLOR_TYPE_11000.COLOR_TYPE_11000_COLOR
         ' Only Area(0) is filled, matching an area count of 1.
         bcrConf.iAreaNumber = 1
         bcrConf.Area(0).dwEnableBcType = &H1000000                                  'Enable CODE3OF9 Barcode
@@ -475,7 +475,6 @@ CLOSE_DEV:
 
         'Mark output
         Dim lCnt As Integer = 0
-        Dim lNum As Integer
         Dim r As Integer
         ' Marks are read row by row, so row r, column c is pMarks(r * iColumns + c). With zero
         ' rows only the header line is written.

@@ -39,12 +39,11 @@ Module Module1
         Dim pBarcodeSize(9) As Integer
 
         Dim lBarcodeCount As Integer = 0
-        Dim ret As Boolean
         Dim i1 As Integer
         SkDv_GetContDataBarcodesCount_Now(hSkDevice, lBarcodeCount)
         For i1 = 1 To lBarcodeCount
             pBarcodeSize(i1 - 1) = 288
-            ret = CBool(SkDv_GetContDataBarcodesData_Now(hSkDevice, i1, pDataBcType(i1 - 1), pDataBarcode(i1 - 1, 0), pBarcodeSize(i1 - 1)))
+            SkDv_GetContDataBarcodesData_Now(hSkDevice, i1, pDataBcType(i1 - 1), pDataBarcode(i1 - 1, 0), pBarcodeSize(i1 - 1))
         Next
 
         ' Three or fewer front rows stop and reject the sheet. Otherwise, front mark bytes 1, 3

@@ -57,8 +57,8 @@ Public Class OMRAPI_Sample
         Dim strTime As String
 
         'チェック項目をフラグにセットする
-        bPrint = IIf(CHECK_PRINT.Checked = True, True, False)
-        bReadBarCode = IIf(CHECK_BARCODE.Checked = True, True, False)
+        bPrint = CHECK_PRINT.Checked
+        bReadBarCode = CHECK_BARCODE.Checked
 
         'OMR機器をオープン
         dwStatus = OMR_OpenDeviceUSB
@@ -535,7 +535,7 @@ OPENDEVICE_ERROR:
         pstrTime = NowDate.ToString("yyyyMMddHHmmssfff")
 
         ' Files go to the folder the program runs from.
-        pstrFolderPath = My.Application.Info.DirectoryPath.ToString()
+        pstrFolderPath = My.Application.Info.DirectoryPath
 
 
     End Sub
