@@ -43,15 +43,15 @@ Public Class OMRAPI_Sample
         Dim iCount As Integer
         Dim nAreaCount As Integer = 0               'バーコードエリア数
         Dim nReadCount As Integer = 0               'バーコード読込数
-        Dim pnBcDataLen(10) As Integer              'バーコードのデータ長
-        Dim pszBcType(10) As Byte                   'バーコードのデータタイプ
+        Dim pnBcDataLen(SR_BARCODE_NUMBER_MAX) As Integer              'バーコードのデータ長
+        Dim pszBcType(SR_BARCODE_NUMBER_MAX) As Byte                   'バーコードのデータタイプ
         ' Row i holds barcode i. VB stores rectangular arrays row by row, so each row is 257 bytes
         ' and row 2 starts at offset 2 * 257 = 514. Only 11 type and length slots exist, so they
         ' cover indexes 0 to 10.
         Dim pszBcData(64, 256) As Byte              'バーコードのデータバッファ
         Dim bOpenFg As Integer
 
-        Dim Area(10) As OMR_BARCODE_AREA                'バーコードエリア構造体
+        Dim Area(SR_BARCODE_NUMBER_MAX) As OMR_BARCODE_AREA                'バーコードエリア構造体
         Dim strTextBuffer As String                     'テキストバッファ
         Dim strFilePath As String
         Dim strTime As String
@@ -201,7 +201,7 @@ Public Class OMRAPI_Sample
                 ErrorMessage("OMR_SetBarCodeReadType", OMR_GetLastError)
                 GoTo OPENDEVICE_ERROR
             End If
-            bReturn = OMR_SetBarCodeCheckDigit("a"c, 0)        'チェックデジット条件
+            bReturn = OMR_SetBarCodeCheckDigit("a"c, SR_BARCODE_CD.SR_BARCODE_CD_DISABLE)        'チェックデジット条件
             If Not bReturn Then
                 ErrorMessage("OMR_SetBarCodeCheckDigit", OMR_GetLastError)
                 GoTo OPENDEVICE_ERROR
@@ -311,7 +311,7 @@ Public Class OMRAPI_Sample
             MarkInfo.rows = SR_ROW_MAX
             strTextBuffer += "[Front MarkData]" & vbCrLf
 
-            dwStatus = OMR_GetMarks(0, MarkInfo, MarkData(0)) 'OMRデータ読込
+            dwStatus = OMR_GetMarks(SR_PAGE.SR_PAGE_FRONT, MarkInfo, MarkData(0)) 'OMRデータ読込
             If OMR_STATUS.SR_SUCCESS <> dwStatus Then
                 ErrorMessage("OMR_GetMarks", dwStatus)
                 Exit While
@@ -323,7 +323,7 @@ Public Class OMRAPI_Sample
             ' lBackSensorUnit is 1.
             If ((dwDeviceInfo And SR_DEVICE_UNIT_BACK_MASK) = SR_DEVICE_UNIT_BACK) And (lBackSensorUnit = SR_ENABLE) Then
                 strTextBuffer += "[Back MarkData]" & vbCrLf
-                dwStatus = OMR_GetMarks(1, MarkInfo, MarkData(0)) 'OMRデータ読込
+                dwStatus = OMR_GetMarks(SR_PAGE.SR_PAGE_BACK, MarkInfo, MarkData(0)) 'OMRデータ読込
                 If OMR_STATUS.SR_SUCCESS <> dwStatus Then
                     ErrorMessage("OMR_GetMarks", dwStatus)
                     Exit While
